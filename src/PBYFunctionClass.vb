@@ -56,6 +56,7 @@ Friend Class PBYFunctionClass
         Public LastHomeByYearDate As Date
         Public SizeOfFrames As Double
         Public SizeOfIcons As Double
+        Public ShowFrameOnCrop As Boolean
         Friend Sub New()
             SetDefault()
         End Sub
@@ -68,6 +69,7 @@ Friend Class PBYFunctionClass
             LastHomeByYearDate = Now.AddDays(45)
             SizeOfFrames = 100.0
             SizeOfIcons = 75.0
+            ShowFrameOnCrop = False
         End Sub
         Friend Sub GetValue(ByVal Value As myState1)
             WindowState = Value.WindowState
@@ -77,6 +79,7 @@ Friend Class PBYFunctionClass
             LastadBackDate = Value.LastadBackDate
             SizeOfFrames = Value.SizeOfFrames
             SizeOfIcons = Value.SizeOfIcons
+            ShowFrameOnCrop = Value.ShowFrameOnCrop
         End Sub
         Friend Sub Load()
             Dim strpath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Photo-Selvotec")

@@ -13,7 +13,7 @@ Imports System.Collections.ObjectModel
 Imports BraviMex_Viewer
 Imports System.Xml
 Public Class Window_Main
-    Dim MyState As New MyFunctionClass.myState()
+    Dim MyState As New PBYFunctionClass.myState1()
     Dim MySetting As New PBYFunctionClass.mySetting
     Dim LoadPageByYearDate As Boolean = False
     Dim LoadPageByJustSetup As Boolean = False
@@ -39,11 +39,11 @@ Public Class Window_Main
                 LoadPageByYearDate = True
             End If
         End If
-        Me.Height = MyState.PBY_WindowHeight
-        Me.Width = MyState.PBY_WindowWidth
-        Me.WindowState = MyState.PBY_WindowState
-        Slider_Frame.Value = MyState.PBY_SizeOfFrames
-        Slider_Icon.Value = MyState.PBY_SizeOfIcons
+        Me.Height = MyState.WindowHeight
+        Me.Width = MyState.WindowWidth
+        Me.WindowState = MyState.WindowState
+        Slider_Frame.Value = MyState.SizeOfFrames
+        Slider_Icon.Value = MyState.SizeOfIcons
         MySetting.Load()
 
         ListBox_Frame.DataContext = myFrameLib
@@ -89,7 +89,7 @@ Public Class Window_Main
         ' fails, the date is left unchanged, so the next close tries again.
         If LoadPageByYearDate = True Then
             Try
-                Dim CultureString As String = Threading.Thread.CurrentThread.CurrentUICulture.Name
+                Dim CultureString As String = System.Threading.Thread.CurrentThread.CurrentUICulture.Name
                 If CultureString.ToLower.StartsWith("zh") Then
                     System.Diagnostics.Process.Start("http://www.frame-studio.example/?utm_source=PBY2&utm_medium=Year&utm_content=Year&L=" & CultureString & "&utm_campaign=PBY2Main_AA_SE_" & MySetting.AutoSetFileAssoc.ToString & CStr(MySetting.SaveEXIF))
                 Else
@@ -102,18 +102,18 @@ Public Class Window_Main
 
 
         End If
-        MyState.PBY_SizeOfFrames = Slider_Frame.Value
-        MyState.PBY_SizeOfIcons = Slider_Icon.Value
+        MyState.SizeOfFrames = Slider_Frame.Value
+        MyState.SizeOfIcons = Slider_Icon.Value
         ' Only a normal window's size is saved, so maximized bounds never replace the restore
         ' size. A minimized window is stored as Normal, so the next start is never minimized.
         If Me.WindowState = System.Windows.WindowState.Normal Then
-            MyState.PBY_WindowHeight = Me.Height
-            MyState.PBY_WindowWidth = Me.Width
+            MyState.WindowHeight = Me.Height
+            MyState.WindowWidth = Me.Width
         End If
         If Me.WindowState = System.Windows.WindowState.Maximized Then
-            MyState.PBY_WindowState = Me.WindowState
+            MyState.WindowState = Me.WindowState
         Else
-            MyState.PBY_WindowState = System.Windows.WindowState.Normal
+            MyState.WindowState = System.Windows.WindowState.Normal
         End If
         MyState.LastadBackDate = UserControlTextAD.LastadBackDate
         MyState.LastUpdateDate = UserControlTextAD.LastUpdateDate
@@ -158,7 +158,7 @@ Public Class Window_Main
         ' once, and any failure is ignored.
         If LoadPageByJustSetup Then
             Try
-                Dim CultureString As String = Threading.Thread.CurrentThread.CurrentUICulture.Name
+                Dim CultureString As String = System.Threading.Thread.CurrentThread.CurrentUICulture.Name
                 If CultureString.ToLower.StartsWith("zh") Then
                     System.Diagnostics.Process.Start("http://www.frame-studio.example/?Form=PBY2JustSetup" & My.Application.Info.Version.Minor.ToString & "&L=" & CultureString)
                 Else
@@ -194,8 +194,8 @@ Public Class Window_Main
             ' Chinese cultures become the three-letter Windows name (chs or cht) so the Select
             ' Case below can tell simplified from traditional. Other cultures use the two-letter
             ' code.
-            Dim CultureString As String = Threading.Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName.ToLower
-            If CultureString = "zh" Then CultureString = Threading.Thread.CurrentThread.CurrentUICulture.ThreeLetterWindowsLanguageName.ToLower
+            Dim CultureString As String = System.Threading.Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName.ToLower
+            If CultureString = "zh" Then CultureString = System.Threading.Thread.CurrentThread.CurrentUICulture.ThreeLetterWindowsLanguageName.ToLower
             Dim di As New DirectoryInfo(My.Application.Info.DirectoryPath)
             ' Reads each .pbyl file beside the executable. A damaged file or item is skipped
             ' without stopping the rest.
@@ -433,7 +433,7 @@ Public Class Window_Main
         Try
             Dim Media As String
             Try
-                Media = "http://www.frame-studio.example/pbyframe2.htm?L=" & Threading.Thread.CurrentThread.CurrentUICulture.Name
+                Media = "http://www.frame-studio.example/pbyframe2.htm?L=" & System.Threading.Thread.CurrentThread.CurrentUICulture.Name
             Catch ex As Exception
                 Media = "http://www.frame-studio.example/pbyframe2.htm"
             End Try
@@ -474,7 +474,7 @@ Public Class Window_Main
             MySetting = x.mySetting
             MySetting.Save()
             If x.SetDefault Then
-                MyState.SetPBYDefault()
+                MyState.SetDefault()
                 MyState.Save()
             End If
 
@@ -1060,12 +1060,12 @@ Public Class Window_Main
         myCrop.ImageRoate = openingImageRoate
         myCrop.Image_frame.Source = Me.Image_frame.Source
         myCrop.Frame_W_H_Raio = Me.Frame_W_H_Raio
-        myCrop.CheckBox_ShowFrame.IsChecked = MyState.PBY_ShowFrameOnCrop
+        myCrop.CheckBox_ShowFrame.IsChecked = MyState.ShowFrameOnCrop
         myCrop.myCropSetting = openingImageCrop
         Dim ShowDialogX As Boolean? = myCrop.ShowDialog
         If ShowDialogX Then
             openingImageCrop = myCrop.myCropSetting
-            MyState.PBY_ShowFrameOnCrop = CBool(myCrop.CheckBox_ShowFrame.IsChecked)
+            MyState.ShowFrameOnCrop = CBool(myCrop.CheckBox_ShowFrame.IsChecked)
             ' Only Image1.Source is replaced; openingImage keeps the full picture, so a later crop
             ' starts from it.
             Image1.Source = DoCrop()
@@ -1227,7 +1227,7 @@ Public Class Window_Main
 
     Private Sub HomePage_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles HomePage.Click
         Try
-            Dim CultureString As String = Threading.Thread.CurrentThread.CurrentUICulture.Name
+            Dim CultureString As String = System.Threading.Thread.CurrentThread.CurrentUICulture.Name
             If CultureString.ToLower.StartsWith("zh") Then
                 System.Diagnostics.Process.Start("http://www.frame-studio.example/?utm_source=PBY2&utm_medium=HomePageButton&utm_content=UI_Click&utm_campaign=PBY2&L=" & CultureString)
             Else

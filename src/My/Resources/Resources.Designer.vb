@@ -44,5 +44,15 @@ Namespace My.Resources
                 resourceCulture = value
             End Set
         End Property
+
+        '''<summary>
+        '''  A blank JPEG whose EXIF items ButtonSave_Click takes as templates.
+        '''</summary>
+        Friend ReadOnly Property i() As System.Drawing.Bitmap
+            Get
+                Dim obj As Object = ResourceManager.GetObject("i", resourceCulture)
+                Return CType(obj, System.Drawing.Bitmap)
+            End Get
+        End Property
     End Module
 End Namespace
