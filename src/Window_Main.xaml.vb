@@ -1443,7 +1443,7 @@ Public Class Window_Main
             ' Sticker coordinates are in ListBox_ImageIcon layout units and are scaled to output
             ' pixels by sW/lW and sH/lH. For example, lW = 800, sW = 1600 and Left = 96 give (96 +
             ' 4) × 2 = 200. Each rotation pivots on the scaled centre, matching
-            ' RenderTransformOrigin 0.5,0.5 in the template.
+            ' RenderTransformOrigin 0.5,0.5 in ControlImageIcon.
             For Each myIcon As ControlImageIcon.Item In ImageIconList
                 Dim myImageDrawing As New ImageDrawing
                 Dim Left As Double = (myIcon.Left + 4) * sW / lW
