@@ -77,6 +77,7 @@ Friend Class PBYFunctionClass
             WindowHeight = Value.WindowHeight
             LastUpdateDate = Value.LastUpdateDate
             LastadBackDate = Value.LastadBackDate
+            LastHomeByYearDate = Value.LastHomeByYearDate
             SizeOfFrames = Value.SizeOfFrames
             SizeOfIcons = Value.SizeOfIcons
             ShowFrameOnCrop = Value.ShowFrameOnCrop
@@ -225,10 +226,10 @@ Friend Class PBYFunctionClass
             ByRef Result As IApplicationAssociationRegistrationUI) As IntPtr
         End Function
 
-        Private Shared IID_ApplicationAssociationRegistration As Guid
-        Private Shared CLSID_ApplicationAssociationRegistration As Guid
-        Private Shared IID_ApplicationAssociationRegistrationUI As Guid
-        Private Shared CLSID_ApplicationAssociationRegistrationUI As Guid
+        Private Shared IID_ApplicationAssociationRegistration As New Guid("{4E530B0A-E611-4C77-A3AC-9031D022281B}")
+        Private Shared CLSID_ApplicationAssociationRegistration As New Guid("{591209C7-767B-42B2-9FBA-44EE4615F2C7}")
+        Private Shared IID_ApplicationAssociationRegistrationUI As New Guid("{1F76A169-F994-40AC-8FC8-0959E8874710}")
+        Private Shared CLSID_ApplicationAssociationRegistrationUI As New Guid("{1968106D-F3B5-44CF-890E-116FCB9ECEF1}")
 
         Private Const CLSCTX_INPROC As Integer = &H1
         Private Const FileAssName As String = "Photo-Bonny2Viewer" & vbNullChar

@@ -1086,11 +1086,11 @@ Public Class Window_Main
     Private Function DoCrop() As ImageSource
         If openingImageCrop Is Nothing Then
             If openingImageRoate Mod 180 = 0 Then
-                openingImageHeight = openingImage.PixelWidth
-                openingImageWidth = openingImage.PixelHeight
-            Else
-                openingImageHeight = openingImage.PixelHeight
                 openingImageWidth = openingImage.PixelWidth
+                openingImageHeight = openingImage.PixelHeight
+            Else
+                openingImageWidth = openingImage.PixelHeight
+                openingImageHeight = openingImage.PixelWidth
             End If
             Return openingImage
         End If
