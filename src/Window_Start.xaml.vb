@@ -14,14 +14,16 @@ Partial Public Class WindowStart
         End If
 
         w.Close()
+        Close()
     End Sub
 
     ''' <summary>
     ''' The fade runs one second in and one second back out because of AutoReverse, so the splash
-    ''' closes about two seconds after loading.
+    ''' closes about two seconds after loading, unless the association dialog is still open; then
+    ''' Button1_Click closes it once the dialog has closed.
     ''' </summary>
     Private Sub StoryboardCompleted(ByVal sender As Object, ByVal e As EventArgs)
-        Close()
+        If OwnedWindows.Count = 0 Then Close()
     End Sub
 
     Private Sub ShowWindowMain()

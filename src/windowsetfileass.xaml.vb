@@ -87,10 +87,11 @@ Public Class WindowSetFileAss
     Private Const CLSCTX_INPROC = 1
     ''' <summary>
     ''' The registered-application name passed to the COM calls ends in an explicit null char. It
-    ''' must match the RegisteredApplications value name written in SetRegFileAssoc, because the
-    ''' default-programs interface looks the application up by that name.
+    ''' must match the RegisteredApplications value name written by
+    ''' PBYFunctionClass.FileAssoc.SetRegFileAssoc, because the default-programs interface looks
+    ''' the application up by that name.
     ''' </summary>
-    Private Const FileAssName As String = "BraviMexViewer" & vbNullChar
+    Private Const FileAssName As String = "Photo-Bonny2Viewer" & vbNullChar
     Private pAARUI As IApplicationAssociationRegistrationUI
     Private pAAR As IApplicationAssociationRegistration
 
