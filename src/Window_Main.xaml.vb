@@ -934,8 +934,8 @@ Public Class Window_Main
     End Sub
 
     ''' <summary>
-    ''' Attached to thumbnails in ListBox_Frame, so dragging a frame thumbnail onto the picture adds
-    ''' it as a sticker. Any open pen session is finished first.
+    ''' Attached to thumbnails in ListBox_Frame and ListBox_Icons, so dragging a frame or sticker
+    ''' thumbnail onto the picture adds it as a sticker. Any open pen session is finished first.
     ''' </summary>
     Private Sub IconListMouseLeftButtonDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         If e.LeftButton = MouseButtonState.Pressed Then
