@@ -311,8 +311,7 @@ Public Class WindowSetFileAss
             RegKey.SetValue(".gif", "BraviMexViewer.gifimage")
             RegKey.SetValue(".png", "BraviMexViewer.pngimage")
             RegKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\RegisteredApplications")
-            ' The value name here is what FileAssName refers to, minus its trailing null char. The
-            ' value data is the Capabilities path relative to HKEY_LOCAL_MACHINE.
+            ' The value data is the Capabilities path relative to HKEY_LOCAL_MACHINE.
             RegKey.SetValue("BraviMexViewer", "Software\BraviMex\Viewer\Capabilities")
             RegKey.Close()
         Catch ex As Exception
