@@ -180,9 +180,9 @@ Partial Public Class ControlImageIcon
         Dim left As Double
 
         If left >= 0 Then
-            ' This replaces myRoate rather than adding to it: 0.7 times this event's horizontal
-            ' change, so 100 gives 70.
-            myRoate = e.HorizontalChange * 0.7
+            ' Adds 0.7 times this event's horizontal change to myRoate, so a change of 100 turns
+            ' it 70 degrees further and a later drag goes on from the angle already set.
+            myRoate += e.HorizontalChange * 0.7
         End If
     End Sub
 

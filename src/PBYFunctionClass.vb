@@ -264,6 +264,7 @@ Friend Class PBYFunctionClass
               <[In](), MarshalAs(UnmanagedType.LPWStr)> ByRef pszAppRegistryName As System.Text.StringBuilder, _
               <Out()> ByVal pfDefault As Boolean) As IntPtr
 
+            <PreserveSig()> _
             Function QueryAppIsDefaultAll(<[In]()> ByVal alQueryLevel As ASSOCIATIONLEVEL, <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszAppRegistryName As String, <Out()> ByRef pfDefault As Boolean) As IntPtr
 
             Function SetAppAsDefault( _
@@ -271,6 +272,7 @@ Friend Class PBYFunctionClass
               <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszSet As System.Text.StringBuilder, _
               <[In]()> ByVal atSetType As ASSOCIATIONTYPE) As IntPtr
 
+            <PreserveSig()> _
             Function SetAppAsDefaultAll( _
               <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszAppRegistryName As String) As IntPtr
 
@@ -303,8 +305,8 @@ Friend Class PBYFunctionClass
                             pAAR.SetAppAsDefaultAll(FileAssName)
                         Catch ex As Exception
                         End Try
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(pAAR)
                     End If
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(pAAR)
                 End If
             Catch ex As Exception
             End Try
@@ -319,22 +321,22 @@ Friend Class PBYFunctionClass
             Dim rkUser As RegistryKey
             rkUser = Registry.ClassesRoot
             Try
-                rkUser = Registry.ClassesRoot.CreateSubKey("Software\Applications\Photo-Bonny2Viewer.exe\shell\open\command")
+                rkUser = Registry.ClassesRoot.CreateSubKey("Applications\Photo-Bonny2Viewer.exe\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
                 rkUser.Close()
             Catch ex As Exception
             End Try
 
             Try
-                rkUser = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.jpgimage\shell\open\command")
+                rkUser = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.jpgimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
-                rkUser = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.tifimage\shell\open\command")
+                rkUser = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.tifimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
-                rkUser = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.bmpimage\shell\open\command")
+                rkUser = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.bmpimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
-                rkUser = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.gifimage\shell\open\command")
+                rkUser = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.gifimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
-                rkUser = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.pngimage\shell\open\command")
+                rkUser = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.pngimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
                 rkUser.Close()
             Catch ex As Exception
@@ -377,15 +379,15 @@ Friend Class PBYFunctionClass
             End Try
 
             Try
-                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.jpgimage\shell\open\command")
+                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.jpgimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
-                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.tifimage\shell\open\command")
+                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.tifimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
-                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.bmpimage\shell\open\command")
+                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.bmpimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
-                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.gifimage\shell\open\command")
+                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.gifimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
-                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.pngimage\shell\open\command")
+                rkUser = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.pngimage\shell\open\command")
                 rkUser.SetValue("", """" & My.Application.Info.DirectoryPath & "\Photo-Bonny2Viewer.exe"" ""%1""")
                 rkUser.Close()
             Catch ex As Exception

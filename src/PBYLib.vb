@@ -24,12 +24,24 @@ Imports System.Runtime.Serialization.Formatters.Binary
     End Structure
     Public Items() As PBYLibItem
 
+    ' Load builds only the library's own types from a file; any other type stops the load.
+    Private NotInheritable Class LibBinder
+        Inherits SerializationBinder
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            For Each t As Type In New Type() {GetType(PBYLib), GetType(PBYLibItem), GetType(PBYLibItem())}
+                If t.FullName = typeName Then Return t
+            Next
+            Throw New SerializationException("Unexpected type: " & typeName)
+        End Function
+    End Class
+
     Public Sub Load(ByVal FileName As String)
         Dim fle As New IO.FileInfo(FileName)
         Dim streamname As Stream
         If fle.Exists Then
             Try
                 Dim formatter As IFormatter = New BinaryFormatter()
+                formatter.Binder = New LibBinder()
                 streamname = New FileStream(FileName, FileMode.Open, FileAccess.Read, FileShare.Read)
                 Try
                     Dim p As PBYLib = formatter.Deserialize(streamname)

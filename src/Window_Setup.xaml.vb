@@ -125,7 +125,7 @@ Partial Public Class WindowSetup
     Private Sub SaveUserName_CheckChanged()
         If Initialize = True AndAlso mySetting IsNot Nothing Then
             mySetting.SaveUserName = Me.SaveUserName.IsChecked
-
+            Me.Panel_UserName.Visibility = If(Me.SaveUserName.IsChecked, Visibility.Visible, Visibility.Collapsed)
             Me.TextBox_AuthorName.IsEnabled = Me.SaveEXIF.IsChecked And Me.SaveUserName.IsChecked
             Me.TextBox_Copyright.IsEnabled = Me.SaveEXIF.IsChecked And Me.SaveUserName.IsChecked
         End If

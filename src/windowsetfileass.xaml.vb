@@ -47,6 +47,7 @@ Public Class WindowSetFileAss
             <[In](), MarshalAs(UnmanagedType.LPWStr)> ByRef pszAppRegistryName As StringBuilder, _
             <Out()> ByVal pfDefault As Boolean) As IntPtr
 
+        <PreserveSig()> _
         Function QueryAppIsDefaultAll( _
             <[In]()> ByVal alQueryLevel As ASSOCIATIONLEVEL, _
             <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszAppRegistryName As String, _
@@ -57,6 +58,7 @@ Public Class WindowSetFileAss
             <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszSet As StringBuilder, _
             <[In]()> ByVal atSetType As ASSOCIATIONTYPE) As IntPtr
 
+        <PreserveSig()> _
         Function SetAppAsDefaultAll( _
             <[In](), MarshalAs(UnmanagedType.LPWStr)> ByVal pszAppRegistryName As String) As IntPtr
 
@@ -251,7 +253,7 @@ Public Class WindowSetFileAss
         '  'RegisteredApplications'
         Dim RegKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot
         Try
-            RegKey = Registry.ClassesRoot.CreateSubKey("Software\Applications\BraviMexViewer.exe\shell\open\command")
+            RegKey = Registry.ClassesRoot.CreateSubKey("Applications\BraviMexViewer.exe\shell\open\command")
             ' With DirectoryPath C:\My Apps this writes "C:\My Apps\BraviMexViewer.exe" "%1". The
             ' quotes keep a path with spaces as one argument, and the shell replaces %1 with the
             ' opened file's path.
@@ -262,15 +264,15 @@ Public Class WindowSetFileAss
         End Try
 
         Try
-            RegKey = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.jpgimage\shell\open\command")
+            RegKey = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.jpgimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
-            RegKey = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.tifimage\shell\open\command")
+            RegKey = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.tifimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
-            RegKey = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.bmpimage\shell\open\command")
+            RegKey = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.bmpimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
-            RegKey = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.gifimage\shell\open\command")
+            RegKey = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.gifimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
-            RegKey = Registry.ClassesRoot.CreateSubKey("Software\BraviMexViewer.pngimage\shell\open\command")
+            RegKey = Registry.ClassesRoot.CreateSubKey("BraviMexViewer.pngimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
             RegKey.Close()
         Catch ex As Exception
@@ -319,16 +321,16 @@ Public Class WindowSetFileAss
         End Try
 
         Try
-            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.jpgimage\shell\open\command")
+            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.jpgimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
 
-            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.tifimage\shell\open\command")
+            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.tifimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
-            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.bmpimage\shell\open\command")
+            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.bmpimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
-            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.gifimage\shell\open\command")
+            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.gifimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
-            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\Applications\BraviMexViewer.pngimage\shell\open\command")
+            RegKey = Registry.CurrentUser.CreateSubKey("Software\Classes\BraviMexViewer.pngimage\shell\open\command")
             RegKey.SetValue("", """" + My.Application.Info.DirectoryPath + "\BraviMexViewer.exe"" ""%1""")
             RegKey.Close()
         Catch ex As Exception

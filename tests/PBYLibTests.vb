@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.IO.Compression
+Imports System.Runtime.Serialization
 Imports System.Runtime.Serialization.Formatters.Binary
 
 Public Class PBYLibTests
@@ -40,6 +41,27 @@ Public Class PBYLibTests
 
         Assert.Null(read.Items)
         Assert.Equal("", read.LibName)
+    End Sub
+
+    <Serializable()> Public Class OtherObject
+        Public Shared Built As Boolean
+        <OnDeserialized()> Private Sub Deserialized(ByVal context As StreamingContext)
+            Built = True
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub LoadBuildsNoObjectOfAnotherType()
+        Dim st As New MemoryStream()
+        Call New BinaryFormatter().Serialize(st, New OtherObject)
+        Dim fileName As String = WriteLibFile(st.ToArray())
+
+        Dim read As New PBYLib
+        read.Load(fileName)
+        File.Delete(fileName)
+
+        Assert.False(OtherObject.Built)
+        Assert.Null(read.Items)
     End Sub
 
     <Fact>

@@ -162,8 +162,13 @@ Namespace My
                     End If
                     MyWindows.s_WindowBeingCreated.Add(GetType(T), Nothing)
                     ' A new window is made only when the stored field is Nothing; otherwise the
-                    ' existing one is returned.
-                    Return New T()
+                    ' existing one is returned. The type leaves the table once its constructor
+                    ' ends, so a property set to Nothing makes a new window when read again.
+                    Try
+                        Return New T()
+                    Finally
+                        MyWindows.s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 End If
                 Return instance
             End Function
