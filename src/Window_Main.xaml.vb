@@ -1574,7 +1574,8 @@ Public Class Window_Main
                             System.IO.Directory.CreateDirectory(folder)
                         End If
                         folder = System.IO.Path.Combine(folder, "temp.jpg")
-                        ' Saved again at quality 100, as the first save, rather than the encoder's default.
+                        ' Saved again at quality 100, as the first save, rather than at the
+                        ' encoder's default.
                         Dim jpgQuality As New System.Drawing.Imaging.EncoderParameters(1)
                         jpgQuality.Param(0) = New System.Drawing.Imaging.EncoderParameter(System.Drawing.Imaging.Encoder.Quality, 100L)
                         theImage.Save(folder, System.Drawing.Imaging.ImageCodecInfo.GetImageEncoders().First(Function(c) c.FormatID = System.Drawing.Imaging.ImageFormat.Jpeg.Guid), jpgQuality)
