@@ -81,7 +81,7 @@ Partial Public Class WindowSetup
         Me.TextBox_Copyright.IsEnabled = Me.SaveEXIF.IsChecked And Me.SaveUserName.IsChecked
     End Sub
 
-    Private Sub ShowVideo_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles SaveEXIF.Checked
+    Private Sub SaveEXIF_Checked(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles SaveEXIF.Checked
         SaveEXIF_CheckChanged()
     End Sub
 
