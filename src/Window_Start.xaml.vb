@@ -4,7 +4,7 @@ Imports BraviMex_Viewer
 
 
 Partial Public Class WindowStart
-    Private Sub Button1_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
+    Private Sub ButtonSetFileAss_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
         Dim w As New WindowSetFileAss
 
         If w.CheckFileAss() = False Or True Then
@@ -20,7 +20,7 @@ Partial Public Class WindowStart
     ''' <summary>
     ''' The fade runs one second in and one second back out because of AutoReverse, so the splash
     ''' closes about two seconds after loading, unless the association dialog is still open; then
-    ''' Button1_Click closes it once the dialog has closed.
+    ''' ButtonSetFileAss_Click closes it once the dialog has closed.
     ''' </summary>
     Private Sub StoryboardCompleted(ByVal sender As Object, ByVal e As EventArgs)
         If OwnedWindows.Count = 0 Then Close()
