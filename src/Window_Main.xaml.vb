@@ -1245,38 +1245,38 @@ Public Class Window_Main
         Dim setX As Integer
         Dim X As Integer = openingImageWidth
         Dim Y As Integer = openingImageHeight
-        Dim Me_InnerText As String = ""
+        Dim ResizeText As String = ""
         If Slider_ImageSize.Value = Slider_ImageSize.Maximum Then
-            Me_InnerText = My.Resources.UI_Text.PBY_Resize_Osize
+            ResizeText = My.Resources.UI_Text.PBY_Resize_Osize
         Else
             Select Case Slider_ImageSize.Value
                 Case 0
                     setX = 96
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_96
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_96
                 Case 1
                     setX = 320
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_320
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_320
                 Case 2
                     setX = 640
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_640
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_640
                 Case 3
                     setX = 800
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_800
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_800
                 Case 4
                     setX = 1280
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_1280
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_1280
                 Case 5
                     setX = 1600
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_1600
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_1600
                 Case 6
                     setX = 2560
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_2560
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_2560
                 Case 7
                     setX = 3264
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_3264
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_3264
                 Case 8
                     setX = 4000
-                    Me_InnerText = My.Resources.UI_Text.PBY_Resize_4000
+                    ResizeText = My.Resources.UI_Text.PBY_Resize_4000
             End Select
             ' Scales the longer side to the preset and keeps the ratio; a square image takes the
             ' Else branch.
@@ -1288,16 +1288,16 @@ Public Class Window_Main
                 Y = setX
             End If
         End If
-        Me_InnerText &= " " & X.ToString & "x" & Y.ToString
+        ResizeText &= " " & X.ToString & "x" & Y.ToString
         ' The pixel count is rounded to tenths of a megapixel. For example, 4000x3000 = 12,000,000
         ' gives CInt(120) × 0.1 = 12. At 10 or more it is shown as 1.2 in TenMillion units.
         Dim Megapixels As Double = CInt(((X * Y) / 100000)) * 0.1
         If Megapixels >= 10 Then
-            Me_InnerText &= " (" & (CInt(Megapixels) * 0.1).ToString & My.Resources.UI_Text.TenMillion & ")"
+            ResizeText &= " (" & (CInt(Megapixels) * 0.1).ToString & My.Resources.UI_Text.TenMillion & ")"
         ElseIf Megapixels > 0 Then
-            Me_InnerText &= " (" & Megapixels.ToString & My.Resources.UI_Text.Million & ")"
+            ResizeText &= " (" & Megapixels.ToString & My.Resources.UI_Text.Million & ")"
         End If
-        TextBlock_ResizeText.Text = Me_InnerText
+        TextBlock_ResizeText.Text = ResizeText
     End Sub
     Private Sub RefreshTrackBarSize()
         Dim ml As Integer
