@@ -62,8 +62,7 @@ Partial Public Class ControlImageIcon
         ''' </summary>
         Public Property Margin() As System.Windows.Thickness
             Get
-                Dim f As System.Windows.Thickness = New System.Windows.Thickness(_left, _Top, 0, 0)
-                Return f
+                Return New System.Windows.Thickness(_left, _Top, 0, 0)
             End Get
             Set(ByVal value As System.Windows.Thickness)
                 _left = value.Left

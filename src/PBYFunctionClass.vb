@@ -119,9 +119,8 @@ Friend Class PBYFunctionClass
                 Dim st As FileStream
                 Dim sf As IFormatter = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
                 st = New FileStream(strpath, FileMode.Create, FileAccess.Write, FileShare.None)
-                Dim wd As myState1 = Me
                 Try
-                    sf.Serialize(st, wd)
+                    sf.Serialize(st, Me)
                 Catch ex As Exception
                 End Try
                 st.Close()
@@ -190,9 +189,8 @@ Friend Class PBYFunctionClass
                 Dim st As FileStream
                 Dim sf As IFormatter = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
                 st = New FileStream(strpath, FileMode.Create, FileAccess.Write, FileShare.Write)
-                Dim wd As mySetting = Me
                 Try
-                    sf.Serialize(st, wd)
+                    sf.Serialize(st, Me)
                 Catch ex As Exception
                 End Try
                 st.Close()

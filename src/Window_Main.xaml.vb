@@ -223,9 +223,7 @@ Public Class Window_Main
                                     PBYLib.ReadAllBytesFromStream(xdeflateStream, data)
                                     xdeflateStream.Close()
                                     xmemoryStream.Close()
-                                    Dim x As CachedBitmap = BitmapSource.Create(myItem.ThumbnailWidth, myItem.ThumbnailHeight, 0, 0, PixelFormats.Bgra32, Nothing, data, myItem.ThumbnailWidth * 4)
-                                    Icons.IconSource = x
-                                    x = Nothing
+                                    Icons.IconSource = BitmapSource.Create(myItem.ThumbnailWidth, myItem.ThumbnailHeight, 0, 0, PixelFormats.Bgra32, Nothing, data, myItem.ThumbnailWidth * 4)
                                     Icons.IconFileName = fi.FullName
                                     Icons.LibIndex = count
                                 Else
@@ -237,9 +235,7 @@ Public Class Window_Main
                                     PBYLib.ReadAllBytesFromStream(deflateStream, data)
                                     deflateStream.Close()
                                     memoryStream.Close()
-                                    Dim x As CachedBitmap = BitmapSource.Create(myItem.Width, myItem.Height, 0, 0, PixelFormats.Bgra32, Nothing, data, myItem.Width * 4)
-                                    Icons.IconSource = x
-                                    x = Nothing
+                                    Icons.IconSource = BitmapSource.Create(myItem.Width, myItem.Height, 0, 0, PixelFormats.Bgra32, Nothing, data, myItem.Width * 4)
                                     Icons.LibIndex = -1
                                 End If
                                 Select Case CultureString
@@ -769,12 +765,11 @@ Public Class Window_Main
                     PBYLib.ReadAllBytesFromStream(deflateStream, data)
                     deflateStream.Close()
                     memoryStream.Close()
-                    Dim x As CachedBitmap = BitmapSource.Create(thePBYLib.Items(tmpFrame.LibIndex).Width, thePBYLib.Items(tmpFrame.LibIndex).Height, 0, 0, PixelFormats.Bgra32, Nothing, data, thePBYLib.Items(tmpFrame.LibIndex).Width * 4)
+                    Dim x As BitmapSource = BitmapSource.Create(thePBYLib.Items(tmpFrame.LibIndex).Width, thePBYLib.Items(tmpFrame.LibIndex).Height, 0, 0, PixelFormats.Bgra32, Nothing, data, thePBYLib.Items(tmpFrame.LibIndex).Width * 4)
                     Image_frame.Source = x
                     ' Width over height, so 1200x800 gives 1.5. A value of 0 means no frame and is
                     ' passed on to the crop window.
                     Frame_W_H_Raio = x.PixelWidth / x.PixelHeight
-                    x = Nothing
                 ElseIf tmpFrame.LibIndex = -1 Then
                     Image_frame.Source = tmpFrame.IconSource
                     Frame_W_H_Raio = tmpFrame.IconSource.PixelWidth / tmpFrame.IconSource.PixelHeight
@@ -1062,8 +1057,7 @@ Public Class Window_Main
         myCrop.Frame_W_H_Raio = Me.Frame_W_H_Raio
         myCrop.CheckBox_ShowFrame.IsChecked = MyState.ShowFrameOnCrop
         myCrop.myCropSetting = openingImageCrop
-        Dim ShowDialogX As Boolean? = myCrop.ShowDialog
-        If ShowDialogX Then
+        If myCrop.ShowDialog Then
             openingImageCrop = myCrop.myCropSetting
             MyState.ShowFrameOnCrop = CBool(myCrop.CheckBox_ShowFrame.IsChecked)
             ' Only Image1.Source is replaced; openingImage keeps the full picture, so a later crop
@@ -1381,9 +1375,7 @@ Public Class Window_Main
             Dim BaseImage As New TransformedBitmap
             BaseImage.BeginInit()
             BaseImage.Source = CType(Me.Image1.Source, BitmapSource)
-            Dim Angle As Double = Me.openingImageRoate
-            Dim angleTransform As New RotateTransform(Angle)
-            BaseImage.Transform = angleTransform
+            BaseImage.Transform = New RotateTransform(Me.openingImageRoate)
             BaseImage.EndInit()
             Dim sW As Integer = openingImageWidth
             Dim sH As Integer = openingImageHeight
@@ -1468,7 +1460,7 @@ Public Class Window_Main
             drawingContext.Close()
             ' The result is rendered at exactly sW x sH pixels in Pbgra32.
             Dim PBYBitmap As New RenderTargetBitmap(sW, sH, 0, 0, PixelFormats.Pbgra32)
-            PBYBitmap.Render(DirectCast(drawingVisual, Visual))
+            PBYBitmap.Render(drawingVisual)
             Try
                 Dim fs As New FileStream(myDialog.FileName, FileMode.Create)
                 ' FilterIndex is 1-based and follows the filter order above: JPEG, TIFF, PNG, BMP.
