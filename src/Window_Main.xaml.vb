@@ -219,7 +219,7 @@ Public Class Window_Main
                                     Dim xdeflateStream = New IO.Compression.DeflateStream(xmemoryStream, System.IO.Compression.CompressionMode.Decompress)
                                     ' Sized for the thumbnail: ThumbnailWidth × ThumbnailHeight ×
                                     ' 4 bytes plus 1000 spare bytes.
-                                    Dim data(myItem.ThumbnailWidth * myItem.ThumbnailHeight * 4 - 1 + 500 + 500) As Byte
+                                    Dim data(myItem.ThumbnailWidth * myItem.ThumbnailHeight * 4 - 1 + PBYLib.buffer_size + PBYLib.buffer_size) As Byte
                                     PBYLib.ReadAllBytesFromStream(xdeflateStream, data)
                                     xdeflateStream.Close()
                                     xmemoryStream.Close()
@@ -231,7 +231,7 @@ Public Class Window_Main
                                     memoryStream.Write(myItem.Image, 0, myItem.Image.Length)
                                     memoryStream.Position = 0
                                     Dim deflateStream = New IO.Compression.DeflateStream(memoryStream, IO.Compression.CompressionMode.Decompress)
-                                    Dim data(myItem.Width * myItem.Height * 4 - 1 + 500 + 500) As Byte
+                                    Dim data(myItem.Width * myItem.Height * 4 - 1 + PBYLib.buffer_size + PBYLib.buffer_size) As Byte
                                     PBYLib.ReadAllBytesFromStream(deflateStream, data)
                                     deflateStream.Close()
                                     memoryStream.Close()
@@ -761,7 +761,7 @@ Public Class Window_Main
                     Dim deflateStream = New IO.Compression.DeflateStream(memoryStream, IO.Compression.CompressionMode.Decompress)
                     ' Allocates W × H × 4 bytes of BGRA pixels plus 1000 spare bytes; 100x80 gives
                     ' 32,000 + 1,000. The stride passed to BitmapSource.Create is W × 4.
-                    Dim data(thePBYLib.Items(tmpFrame.LibIndex).Width * thePBYLib.Items(tmpFrame.LibIndex).Height * 4 - 1 + 500 + 500) As Byte
+                    Dim data(thePBYLib.Items(tmpFrame.LibIndex).Width * thePBYLib.Items(tmpFrame.LibIndex).Height * 4 - 1 + PBYLib.buffer_size + PBYLib.buffer_size) As Byte
                     PBYLib.ReadAllBytesFromStream(deflateStream, data)
                     deflateStream.Close()
                     memoryStream.Close()

@@ -79,7 +79,7 @@ Public Class PBYLibTests
         packed.Position = 0
 
         ' Sized as LoadLibs sizes it: W x H x 4 bytes plus 1000 spare bytes.
-        Dim data(W * H * 4 - 1 + 500 + 500) As Byte
+        Dim data(W * H * 4 - 1 + PBYLib.buffer_size + PBYLib.buffer_size) As Byte
         Dim count As Integer = PBYLib.ReadAllBytesFromStream(New DeflateStream(packed, CompressionMode.Decompress), data)
 
         Assert.Equal(pixels.Length, count)
